@@ -39,7 +39,7 @@ Public Class CommSocket
     ' Global number representing the type of connection we are using for the current socket
     Private gCommType As Int32
     ' _serialPort is a SerialPort object connection to a specific serial port.
-    Public Shared _serialPort As SerialPort
+    Public Shared _serialPort As IO.Ports.SerialPort
     ' Keeps details about the current local UDP connection.
     Public UdpLocalEndPoint As IPEndPoint
     ' Indicates whether binding on the previous communication with the device failed.
@@ -76,7 +76,7 @@ Public Class CommSocket
     Public Sub InitCOM(ByVal comPort As Integer)
         ' _serialPort is Shared, so every CommSocket instance uses one port object.
         If (_serialPort Is Nothing) Then
-            _serialPort = New SerialPort()
+            _serialPort = New IO.Ports.SerialPort()
         Else
             ' While the port is open, the call returns without changes, so a different comPort
             ' number is ignored until CloseCOM runs.
@@ -302,13 +302,13 @@ Public Class CommSocket
         Dim sendingBackColor As Color
         sendingBackColor = Main.lblInfo.BackColor
 
-        Dim devIP As IPAddress = IPAddress.Parse(pIPAddress)
+        Dim devIP As Net.IPAddress = Net.IPAddress.Parse(pIPAddress)
         Dim localEndPoint As New IPEndPoint(devIP, 50000)
         Dim countSentBytes As Integer = 102
         ' The packet layout is 2 bytes page number, 2 bytes length, 100 data bytes, then a 2-byte
         ' "AA" trailer: 106 bytes, indexes 0..105.
         Dim tmpBuff(0 To countSentBytes + 3) As Byte
-        Dim multicastAddr As IPAddress
+        Dim multicastAddr As Net.IPAddress
         Dim receiveTimeout As DateTime
         Dim Remote As IPEndPoint
         Dim s As Socket = Nothing
@@ -676,12 +676,12 @@ Public Class CommSocket
     ' INPUT: device IP address and UDP device port
     Public Sub InitUDP(ByVal IPStr As String, ByVal DevicePort As Integer)
         Try
-            connection._IPAddress = IPAddress.Parse(IPStr).ToString()
+            connection._IPAddress = Net.IPAddress.Parse(IPStr).ToString()
             connection._UDPPort = DevicePort
             udpClientSocket = New UdpClient
 
             udpClientSocket.Connect(New IPEndPoint(
-                             IPAddress.Parse(connection._IPAddress),
+                             Net.IPAddress.Parse(connection._IPAddress),
                              connection._UDPPort))
         Catch ex As Exception
             ' Falls back to Connect with a host name only when the exception text contains this
@@ -712,9 +712,9 @@ Public Class CommSocket
         CheckIPvalidation(pIPAddress)
 
         Dim count As Integer
-        Dim devIP As IPAddress = IPAddress.Parse(pIPAddress)
+        Dim devIP As Net.IPAddress = Net.IPAddress.Parse(pIPAddress)
         Dim localEndPoint As New IPEndPoint(devIP, 50000)
-        Dim multicastAddr As IPAddress
+        Dim multicastAddr As Net.IPAddress
         Dim receiveTimeout As DateTime
         Dim Remote As IPEndPoint
         Dim s As Socket = Nothing
@@ -830,9 +830,9 @@ Public Class CommSocket
         Array.Clear(cmdArrayRes, 0, 6)
         CheckIPvalidation(pIPAddress)
 
-        Dim devIP As IPAddress = IPAddress.Parse(pIPAddress)
+        Dim devIP As Net.IPAddress = Net.IPAddress.Parse(pIPAddress)
         Dim localEndPoint As New IPEndPoint(devIP, 50000)
-        Dim multicastAddr As IPAddress
+        Dim multicastAddr As Net.IPAddress
         Dim receiveTimeout As DateTime
         Dim Remote As IPEndPoint
         Dim s As Socket = Nothing

@@ -6,7 +6,7 @@ Imports System.IO.Ports
 Imports System.Text
 Public Class frmMain
 
-    Dim WithEvents _serialPort As SerialPort
+    Dim WithEvents _serialPort As IO.Ports.SerialPort
     Public Event BeforeReceive As EventHandler
 
     Public Event AfterReceive As EventHandler
