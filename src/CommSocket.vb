@@ -432,7 +432,7 @@ Public Class CommSocket
                     ' Disable broadcast option
                     s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, False)
 
-                    If (UdpLocalEndPoint Is Nothing) And IsBindingFailed = True Or UdpLocalEndPoint.Port = 0 Then
+                    If (UdpLocalEndPoint Is Nothing) OrElse IsBindingFailed = True OrElse UdpLocalEndPoint.Port = 0 Then
                         ' Keeps the local endpoint the OS assigned, so the next call's Bind reuses
                         ' the same local port.
                         UdpLocalEndPoint = s.LocalEndPoint
@@ -793,7 +793,7 @@ Public Class CommSocket
                     rBuff = tmpBuff
                 End If
 
-                If (UdpLocalEndPoint Is Nothing) And IsBindingFailed = True Or UdpLocalEndPoint.Port = 0 Then
+                If (UdpLocalEndPoint Is Nothing) OrElse IsBindingFailed = True OrElse UdpLocalEndPoint.Port = 0 Then
                     UdpLocalEndPoint = s.LocalEndPoint
                 End If
             Else

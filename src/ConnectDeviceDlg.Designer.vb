@@ -25,6 +25,7 @@ Partial Class ConnectDeviceDlg
     Me.GroupBox2 = New System.Windows.Forms.GroupBox
     Me.grpSerial = New System.Windows.Forms.GroupBox
     Me.cmbComPorts = New System.Windows.Forms.ComboBox
+    Me.btnRefreshPorts = New System.Windows.Forms.Button
     Me.rbnSerial = New System.Windows.Forms.RadioButton
     Me.rbnEthernet = New System.Windows.Forms.RadioButton
     Me.grpEth = New System.Windows.Forms.GroupBox
@@ -107,6 +108,7 @@ Partial Class ConnectDeviceDlg
     'grpSerial
     '
     Me.grpSerial.Controls.Add(Me.cmbComPorts)
+    Me.grpSerial.Controls.Add(Me.btnRefreshPorts)
     Me.grpSerial.Location = New System.Drawing.Point(16, 301)
     Me.grpSerial.Name = "grpSerial"
     Me.grpSerial.Size = New System.Drawing.Size(262, 51)
@@ -122,6 +124,15 @@ Partial Class ConnectDeviceDlg
     Me.cmbComPorts.Name = "cmbComPorts"
     Me.cmbComPorts.Size = New System.Drawing.Size(128, 21)
     Me.cmbComPorts.TabIndex = 4
+    '
+    'btnRefreshPorts
+    '
+    Me.btnRefreshPorts.Location = New System.Drawing.Point(19, 18)
+    Me.btnRefreshPorts.Name = "btnRefreshPorts"
+    Me.btnRefreshPorts.Size = New System.Drawing.Size(75, 23)
+    Me.btnRefreshPorts.TabIndex = 5
+    Me.btnRefreshPorts.Text = "Refresh"
+    Me.btnRefreshPorts.UseVisualStyleBackColor = True
     '
     'rbnSerial
     '
@@ -422,6 +433,7 @@ Partial Class ConnectDeviceDlg
   Friend WithEvents iptxtAddress As ipTextbox.ipTextBox
   Friend WithEvents grpSerial As System.Windows.Forms.GroupBox
   Friend WithEvents cmbComPorts As System.Windows.Forms.ComboBox
+  Friend WithEvents btnRefreshPorts As System.Windows.Forms.Button
   Friend WithEvents btnFactoryDefaultAddress As System.Windows.Forms.Button
   Friend WithEvents Label2 As System.Windows.Forms.Label
   Friend WithEvents Label1 As System.Windows.Forms.Label

@@ -277,7 +277,7 @@ Public Class ConnectDeviceDlg
         portTxt.Text = &HC350.ToString
     End Sub
 
-    Private Sub btnRefreshPorts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub btnRefreshPorts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRefreshPorts.Click
         Dim telvilorCdcPorts As List(Of String) = Win32_UsbDevice.GetTelvilorCdcPorts()
         Dim number As Integer
 

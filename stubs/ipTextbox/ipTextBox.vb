@@ -50,7 +50,10 @@ Public Class ipTextBox
     Private Sub Octet_KeyPress(ByVal sender As Object, ByVal e As KeyPressEventArgs)
         If (e.KeyChar = "."c) Then
             Dim i As Integer = Array.IndexOf(octets, sender)
-            If (i < 3) Then octets(i + 1).Focus()
+            If (i < 3) Then
+                octets(i + 1).Focus()
+                octets(i + 1).SelectAll()
+            End If
             e.Handled = True
         ElseIf (Not Char.IsDigit(e.KeyChar)) AndAlso (Not Char.IsControl(e.KeyChar)) Then
             e.Handled = True
