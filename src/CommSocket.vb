@@ -344,7 +344,7 @@ Public Class CommSocket
             Dim remoteEndPoint As New IPEndPoint(devIP, pPort)
 
             ' Each full packet holds countSentBytes - 2 = 100 file bytes. A 1050-byte file gives
-            ' PageMapSize 10 and PageMapResidual 50, so the loop runs i = 0..11.
+            ' PageMapSize 10 and PageMapResidual 50, so the loop runs i = 0..10.
             PageMapSize = CInt(f.Length \ (countSentBytes - 2))
             PageMapResidual = CInt(f.Length Mod (countSentBytes - 2))
 
@@ -364,8 +364,8 @@ Public Class CommSocket
             Main.lblLeftTime.Text = "Uploading ... " & vbCrLf & Main.ProgressBar1.Value.ToString() & "% Completed"
 
             'Sending the file segment on the fly
-            For i As Integer = 0 To PageMapSize + 1
-                If (i = PageMapSize + 1) Then
+            For i As Integer = 0 To PageMapSize
+                If (i = PageMapSize) Then
                     ' ReDim without Preserve gives a fresh zeroed buffer of residual + 6 bytes.
                     ' For a residual of 50 that is 56 bytes: 4 header, 50 data, 2 trailer.
                     ReDim tmpBuff(0 To PageMapResidual + 5)
@@ -450,12 +450,9 @@ Public Class CommSocket
                     Exit Function
                 End If
 
-                ' Progress is scaled so that i = PageMapSize shows 85. The last pass gives
-                ' (PageMapSize + 1) / PageMapSize * 85, which stays at or under the bar's Maximum
-                ' of 100 only when PageMapSize is 6 or more; otherwise the Value setter throws and
-                ' the upload returns -2. When PageMapSize is 0, i / 0 yields NaN, CInt throws, and
-                ' the result is also -2.
-                Percentage = CInt(i / PageMapSize * 85)
+                ' Progress counts the pages sent out of PageMapSize + 1, so the last page, i =
+                ' PageMapSize, shows 85.
+                Percentage = CInt((i + 1) / (PageMapSize + 1) * 85)
 
                 Main.ProgressBar2.Value = Percentage
                 DeviceId = Percentage
