@@ -673,9 +673,9 @@ Public Class CommSocket
     ' INPUT: device IP address and UDP device port
     Public Sub InitUDP(ByVal IPStr As String, ByVal DevicePort As Integer)
         Try
+            udpClientSocket = New UdpClient
             connection._IPAddress = Net.IPAddress.Parse(IPStr).ToString()
             connection._UDPPort = DevicePort
-            udpClientSocket = New UdpClient
 
             udpClientSocket.Connect(New IPEndPoint(
                              Net.IPAddress.Parse(connection._IPAddress),
