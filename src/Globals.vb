@@ -457,7 +457,7 @@ Public Module Globals
         End Sub
 
         Public Sub SetAddress(ByVal index As Integer, ByVal value As Byte)
-            If ((index < 1) Or (index > 6)) Then Return
+            If ((index < 1) Or (index > 4)) Then Return
             _address(index - 1) = value
         End Sub
 
@@ -827,7 +827,7 @@ Public Module Globals
         Private _dimensions As Size
         Private _controlsArea As Rectangle
         Private _margin As Padding
-        Private _buttons As List(Of DeviceButtonGUI)
+        Private _buttons As New List(Of DeviceButtonGUI)
         Private _visualObjects As List(Of GUIVisualObject)
 
         Public Property Dimensions As Size
@@ -1188,20 +1188,6 @@ Public Module Globals
                 _gui.Buttons.Add(New DeviceButtonGUI(4, New Point(stepX + gapX, stepY * 2 - 22), btnSize, "", fnt))
                 _gui.Buttons.Add(New DeviceButtonGUI(5, New Point(0, stepY * 3 - 22), btnSize, "", fnt))
                 _gui.Buttons.Add(New DeviceButtonGUI(6, New Point(stepX + gapX, stepY * 3 - 22), btnSize, "", fnt))
-                _gui.Margin = New Padding(50, 70, 50, 70)
-                _gui.AutoDimensions()
-            ElseIf (Type = DeviceTypes.RC84) Then
-                _name = "RC-6x"
-                _family = DeviceFamilies.RC8
-                _buttonsCount = 6
-                _layout = DeviceLayouts.DYNAMIC
-                gapX = 30
-                _gui.Buttons.Add(New DeviceButtonGUI(1, New Point(0, stepY * 0), btnSize, "", fnt))
-                _gui.Buttons.Add(New DeviceButtonGUI(3, New Point(0, stepY * 2), btnSize, "", fnt))
-                _gui.Buttons.Add(New DeviceButtonGUI(5, New Point(0, stepY * 3), btnSize, "", fnt))
-                _gui.Buttons.Add(New DeviceButtonGUI(2, New Point(stepX + gapX, stepY * 0), btnSize, "", fnt))
-                _gui.Buttons.Add(New DeviceButtonGUI(4, New Point(stepX + gapX, stepY * 2), btnSize, "", fnt))
-                _gui.Buttons.Add(New DeviceButtonGUI(6, New Point(stepX + gapX, stepY * 3), btnSize, "", fnt))
                 _gui.Margin = New Padding(50, 70, 50, 70)
                 _gui.AutoDimensions()
             ElseIf (Type = DeviceTypes.RC6IRP) Then
