@@ -19,6 +19,7 @@ Public Class ConnectTests
     Private Function Connect(ByVal act As Action(Of ConnectDeviceDlg)) As List(Of String)
         Using driver As New DialogDriver(act)
             main.ConnectToSlave.PerformClick()
+            If (driver.Failure IsNot Nothing) Then Throw driver.Failure
             Return driver.Messages
         End Using
     End Function

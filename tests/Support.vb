@@ -70,6 +70,8 @@ Friend Class DialogDriver
     Implements IDisposable
 
     Public ReadOnly Messages As New List(Of String)
+    ' What act threw; thrown inside a timer it would stop the run in an error dialog.
+    Public Failure As Exception
     Private ReadOnly boxTimer As New System.Windows.Forms.Timer With {.Interval = 50}
     Private ReadOnly dialogTimer As New System.Windows.Forms.Timer With {.Interval = 50}
     Private ReadOnly act As Action(Of ConnectDeviceDlg)
@@ -98,8 +100,12 @@ Friend Class DialogDriver
         If (acted) Then
             dlg.Cancel_Button.PerformClick()
         Else
-            act(dlg)
             acted = True
+            Try
+                act(dlg)
+            Catch ex As Exception
+                Failure = ex
+            End Try
         End If
     End Sub
 
