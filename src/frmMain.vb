@@ -294,6 +294,14 @@ Public Class frmMain
                 Me.lblInfo.BackColor = Color.YellowGreen
                 ConnectToSlave.Text = "Disconnect"
                 ConnectToSlave.BackColor = Color.YellowGreen
+                ' Keeps what was connected, so the dialog opens with it next time.
+                If (ConnectDeviceDlg.selectedCommunicationMethod = Globals.CommunicationMethods.Serial_COM) Then
+                    My.Settings.ComPort = ConnectDeviceDlg.selectedComPort
+                Else
+                    My.Settings.ipAddress = ConnectDeviceDlg.selectedIPAddress
+                    My.Settings.UdpPort = ConnectDeviceDlg.selectedEthPort
+                    My.Settings.DeviceName = ConnectDeviceDlg.txtName.Text
+                End If
             End If
         Else
             ConnectToSlave.Text = "Connect"

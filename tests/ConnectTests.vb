@@ -5,14 +5,21 @@ Public Class ConnectTests
 
     Private ReadOnly main As New frmMain
     Private ReadOnly socket As CommSocket = CommSocket.GetInstance()
+    Private ReadOnly settings As Global.P3KWizard.My.MySettings = Global.P3KWizard.My.MySettings.Default
+    Private ReadOnly saved() As Object = {settings.DeviceName, settings.ComPort, settings.ipAddress, settings.UdpPort}
 
     Public Sub New()
         socket.connection = New ConnectionDetails()
         main.Show()
     End Sub
 
+    ' A connect writes the settings; each test leaves them as it found them.
     Public Sub Dispose() Implements IDisposable.Dispose
         main.Dispose()
+        settings.DeviceName = saved(0)
+        settings.ComPort = saved(1)
+        settings.ipAddress = saved(2)
+        settings.UdpPort = saved(3)
     End Sub
 
     ' Clicks Connect on the main window and plays the user in the dialog; returns the messages shown.
@@ -133,8 +140,6 @@ Public Class ConnectTests
 
     <Fact>
     Public Sub DialogOpensFromTheSettingsAndCancelKeepsTheEarlierMethod()
-        Dim settings As Global.P3KWizard.My.MySettings = Global.P3KWizard.My.MySettings.Default
-        Dim saved() As Object = {settings.DeviceName, settings.ComPort, settings.ipAddress, settings.UdpPort}
         settings.DeviceName = "lab-unit"
         settings.ComPort = 5
         settings.ipAddress = "127.0.0.9"
@@ -143,26 +148,37 @@ Public Class ConnectTests
         socket.connection._ComPort = 5
         Dim shown As String = "", serialChecked As Boolean
         Dim dlg As ConnectDeviceDlg = Nothing
-        Try
-            Dim messages As List(Of String) = Connect(Sub(d)
-                                                          dlg = d
-                                                          shown = String.Join("|", d.txtName.Text, d.cmbComPorts.Text, d.iptxtAddress.IPaddress, d.portTxt.Text)
-                                                          serialChecked = d.rbnSerial.Checked
-                                                          ByIP("0.0.0.0", "50000")(d)
-                                                      End Sub)
-            Assert.Equal({"Invalid IP address"}, messages)
-        Finally
-            settings.DeviceName = saved(0)
-            settings.ComPort = saved(1)
-            settings.ipAddress = saved(2)
-            settings.UdpPort = saved(3)
-        End Try
+        Dim messages As List(Of String) = Connect(Sub(d)
+                                                      dlg = d
+                                                      shown = String.Join("|", d.txtName.Text, d.cmbComPorts.Text, d.iptxtAddress.IPaddress, d.portTxt.Text)
+                                                      serialChecked = d.rbnSerial.Checked
+                                                      ByIP("0.0.0.0", "50000")(d)
+                                                  End Sub)
+        Assert.Equal({"Invalid IP address"}, messages)
 
         Assert.Equal("lab-unit|COM5|127.0.0.9|50123", shown)
         Assert.True(serialChecked)
         Assert.Equal(DialogResult.Cancel, dlg.DialogResult)
         Assert.Equal(Globals.CommunicationMethods.Serial_COM, dlg.selectedCommunicationMethod)
         Assert.Equal(5, dlg.selectedComPort)
+    End Sub
+
+    <Fact>
+    Public Sub ConnectionIsKeptSoTheDialogOpensWithItAndAFailedConnectKeepsNothing()
+        Dim shown As String = ""
+        Dim readFields As Action(Of ConnectDeviceDlg) = Sub(d) shown = String.Join("|", d.iptxtAddress.IPaddress, d.portTxt.Text, d.cmbComPorts.Text)
+        Using device As UdpPeer = UdpPeer.Device(), silent As New UdpPeer(Function(r) Nothing), port As New Pty(8, device.Port)
+            Connect(ByIP("127.0.0.1", device.Port.ToString()))
+            main.ConnectToSlave.PerformClick()
+            Assert.Equal({"No response from device"}, Connect(ByIP("127.0.0.1", silent.Port.ToString())))
+            Connect(readFields)
+            Assert.StartsWith("127.0.0.1|" & device.Port & "|", shown)
+
+            Connect(BySerial("COM8"))
+            main.ConnectToSlave.PerformClick()
+            Connect(readFields)
+            Assert.Equal("127.0.0.1|" & device.Port & "|COM8", shown)
+        End Using
     End Sub
 
     <Fact>
