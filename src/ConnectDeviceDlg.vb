@@ -91,12 +91,23 @@ Public Class ConnectDeviceDlg
                     Exit Sub
                 End Try
 
-                Dim machineIP As System.Net.IPEndPoint = New System.Net.IPEndPoint(hostAddress.AddressList(0), Integer.Parse(portTxt.Text))
-                Dim serverAddress As System.Net.IPAddress = System.Net.IPAddress.Parse(hostAddress.AddressList(0).ToString())
+                Try
+                    ' An empty, non-numeric or out-of-range port throws here and is reported as an
+                    ' invalid port, as for By IP.
+                    Dim machineIP As System.Net.IPEndPoint = New System.Net.IPEndPoint(hostAddress.AddressList(0), Integer.Parse(portTxt.Text))
+                    Dim serverAddress As System.Net.IPAddress = System.Net.IPAddress.Parse(hostAddress.AddressList(0).ToString())
 
-                Dim ipString As String = serverAddress.ToString
-                selectedIPAddress = ipString
-                selectedEthPort = Integer.Parse(portTxt.Text)
+                    Dim ipString As String = serverAddress.ToString
+                    selectedIPAddress = ipString
+                    selectedEthPort = Integer.Parse(portTxt.Text)
+                Catch
+
+                    MsgBox("Invalid Port", vbCritical)
+                    Main.ConnectToSlave.Text = "Connect"
+                    Main.lblInfo.Text = "Disconnected"
+
+                    Exit Sub
+                End Try
 
                 Me.Enabled = False
 

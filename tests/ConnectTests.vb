@@ -41,12 +41,12 @@ Public Class ConnectTests
                End Sub
     End Function
 
-    Private Shared Function ByName(ByVal name As String, ByVal port As Integer) As Action(Of ConnectDeviceDlg)
+    Private Shared Function ByName(ByVal name As String, ByVal port As String) As Action(Of ConnectDeviceDlg)
         Return Sub(d)
                    d.rbnEthernet.Checked = True
                    d.rbnByName.Checked = True
                    d.txtName.Text = name
-                   d.portTxt.Text = port.ToString()
+                   d.portTxt.Text = port
                    d.OK_Button.PerformClick()
                End Sub
     End Function
@@ -98,6 +98,7 @@ Public Class ConnectTests
     Public Sub EthernetByNameConnectsThroughTheResolvedAddress()
         Using device As UdpPeer = UdpPeer.Device()
             Assert.Equal({"DNS doesn't exist."}, Connect(ByName("no-such-device.invalid", device.Port)))
+            Assert.Equal({"Invalid Port"}, Connect(ByName("localhost", "")))
             AssertDisconnected()
 
             Assert.Empty(Connect(ByName("localhost", device.Port)))
