@@ -879,6 +879,10 @@ Public Class CommSocket
         Catch ex As Exception
             CommunicateWithDeviceUDPWithCmdArray = -2
             Exit Function
+        Finally
+            If Not (s Is Nothing) Then
+                s.Close()
+            End If
         End Try
 
         ' On success this is the byte count of the last command's reply only.

@@ -525,6 +525,8 @@ Public Module Globals
             r.Size = New SizeF(Me.Width, Me.Height)
 
             e.Graphics.DrawString(s, Me.Font, b, r, sf)
+            b.Dispose()
+            sf.Dispose()
         End Sub
 
     End Class

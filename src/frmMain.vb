@@ -15,7 +15,8 @@ Public Class frmMain
     Private ss As String() = New String() {}
     Dim IsMasterMachineDisconnected As Boolean = False
 
-    Private StringResult As String
+    ' Empty until a reply sets it, so the send loop can test it before the first reply.
+    Private StringResult As String = String.Empty
 
     ''' <summary>
     ''' flag is the wait condition for the send loops; setting it True ends the current wait.
@@ -247,7 +248,10 @@ Public Class frmMain
                     bytesSent = s.ReceiveFrom(reply, 0, s.Available, SocketFlags.None, address)
 
                     s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, False)
-                    If Encoding.ASCII.GetString(reply).Contains("OK") Then Return True
+                    If Encoding.ASCII.GetString(reply).Contains("OK") Then
+                        s.Close()
+                        Return True
+                    End If
                     System.Threading.Thread.Sleep(50)
                 End If
             Catch ex As Exception
@@ -255,6 +259,7 @@ Public Class frmMain
             End Try
         End While
 
+        s.Close()
         Return False
 
     End Function
