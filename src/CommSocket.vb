@@ -326,8 +326,8 @@ Public Class CommSocket
         Try
 
             s = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
-            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, 5000)
+            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, UDP_TIMEOUT_THRESHOLD)
+            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, UDP_TIMEOUT_THRESHOLD)
 
             If (UdpLocalEndPoint Is Nothing) = False Then
                 ' Make sure to set a specific local endpoint when the connection already exists
@@ -405,7 +405,7 @@ Public Class CommSocket
                 End If
 
                 If ByteSentOrError > 0 Or i = PageMapSize + 2 Then
-                    receiveTimeout = DateAndTime.Now.AddMilliseconds(5000)
+                    receiveTimeout = DateAndTime.Now.AddMilliseconds(UDP_TIMEOUT_THRESHOLD)
 
                     ' DoEvents keeps the UI responsive while waiting, which also means other UI
                     ' handlers can run inside this call.
@@ -718,8 +718,8 @@ Public Class CommSocket
 
         Try
             s = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
-            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, 5000)
+            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, UDP_TIMEOUT_THRESHOLD)
+            s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, UDP_TIMEOUT_THRESHOLD)
 
             If (UdpLocalEndPoint Is Nothing) = False Then
                 ' Make sure to set a specific local endpoint when the connection already exists
@@ -745,7 +745,7 @@ Public Class CommSocket
             count = s.SendTo(sBuff, 0, sBuff.Length, SocketFlags.None, remoteEndPoint)
             Dim av As Integer = s.Available
             If (count > 0) Then
-                receiveTimeout = Now.AddMilliseconds(5000)
+                receiveTimeout = Now.AddMilliseconds(UDP_TIMEOUT_THRESHOLD)
 
                 Do Until (s.Available <> 0) OrElse
                         (Now >= receiveTimeout)
@@ -841,8 +841,8 @@ Public Class CommSocket
                 ' A new unbound socket is made per command, so each command leaves from a fresh
                 ' ephemeral port, and UdpLocalEndPoint is neither used nor updated here.
                 s = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-                s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
-                s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, 5000)
+                s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, UDP_TIMEOUT_THRESHOLD)
+                s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, UDP_TIMEOUT_THRESHOLD)
 
                 Dim remoteEndPoint As New IPEndPoint(devIP, pPort)
 
@@ -850,7 +850,7 @@ Public Class CommSocket
                 count = s.SendTo(sBuf, 0, sBuf.Length, SocketFlags.None, remoteEndPoint)
 
                 If (count > 0) Then
-                    receiveTimeout = Now.AddMilliseconds(5000)
+                    receiveTimeout = Now.AddMilliseconds(UDP_TIMEOUT_THRESHOLD)
 
                     Do Until (s.Available <> 0) OrElse
                         (Now >= receiveTimeout)
@@ -1261,7 +1261,7 @@ Public Class CommSocket
         Dim msgLen As Integer = 450
         sBuffPort(5) = Math.Floor(msgLen / 256)
         sBuffPort(6) = msgLen Mod 256
-        sBuffPort(7) = mode
+        sBuffPort(PROTOCOL_INDEX_HEADER_BUTTON_MODE) = mode
 
         If (description Is Nothing) Then
             description = ""
@@ -1270,25 +1270,25 @@ Public Class CommSocket
         ' Bytes 8-39 hold exactly 32 description bytes, zero-padded. Longer text is cut at 32
         ' characters, and a 32-character text leaves no zero byte. Non-ASCII characters are sent
         ' as '?'.
-        For i As Integer = 0 To 31
+        For i As Integer = 0 To MAX_BUTTON_NAME_LENGTH - 1
             If (i < description.Length()) Then
-                sBuffPort(8 + i) = System.Text.Encoding.ASCII.GetBytes(description)(i)
+                sBuffPort(PROTOCOL_INDEX_HEADER_BUTTON_DESCRIPTION + i) = System.Text.Encoding.ASCII.GetBytes(description)(i)
             Else
-                sBuffPort(8 + i) = 0
+                sBuffPort(PROTOCOL_INDEX_HEADER_BUTTON_DESCRIPTION + i) = 0
             End If
         Next
 
         ' Byte 40 is the macro count. Bytes 41-43 are set only for DIGITAL_IN, and every other
         ' byte up to 456 stays zero.
-        sBuffPort(40) = macrosCount
+        sBuffPort(PROTOCOL_INDEX_HEADER_BUTTON_MACROS_COUNT) = macrosCount
 
         If (macroType = Globals.MacroTypes.INACTIVITY) Then
         ElseIf (macroType = Globals.MacroTypes.DIGITAL_IN) Then
-            sBuffPort(41) = digitalEvent
+            sBuffPort(PROTOCOL_INDEX_HEADER_SPECIAL_DIGITAL_EVENT) = digitalEvent
             ' digitalTimeout goes high byte first and must be 0..65535. For example, 300 gives 1
             ' and 44; larger values overflow the Byte.
-            sBuffPort(42) = Math.Floor(digitalTimeout / 256)
-            sBuffPort(43) = digitalTimeout Mod 256
+            sBuffPort(PROTOCOL_INDEX_HEADER_SPECIAL_DIGITAL_TIMEOUT) = Math.Floor(digitalTimeout / 256)
+            sBuffPort(PROTOCOL_INDEX_HEADER_SPECIAL_DIGITAL_TIMEOUT + 1) = digitalTimeout Mod 256
         End If
 
         rcPort = CommunicateWithDevice(pConnectionDetails, sBuffPort, rBuffPort)
@@ -1453,7 +1453,7 @@ Public Class CommSocket
         Dim localUDPAddress As String
         Dim localUDPPort As Int32
 
-        ' Results are left in threadRC and threadRBuff. The UDP port is _UDPPort or a fixed 50000.
+        ' Results are left in threadRC and threadRBuff. The UDP port is _UDPPort or UDP_DEFAULT_PORT.
         If (threadConnectionDetails Is Nothing) Then
             localCommunicationMethod = connection._CommunicationMethod
             localUDPAddress = connection._IPAddress
@@ -1462,7 +1462,7 @@ Public Class CommSocket
         Else
             localCommunicationMethod = threadConnectionDetails._CommunicationMethod
             localUDPAddress = threadConnectionDetails._IPAddress
-            localUDPPort = 50000
+            localUDPPort = UDP_DEFAULT_PORT
             localComPort = threadConnectionDetails._ComPort
         End If
 

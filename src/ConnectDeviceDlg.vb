@@ -284,8 +284,7 @@ Public Class ConnectDeviceDlg
 
     Private Sub btnFactoryDefaultAddress_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnFactoryDefaultAddress.Click
         iptxtAddress.IPaddress = "192.168.1.39"
-        ' &HC350 is 50000, the same port the designer puts in portTxt.
-        portTxt.Text = &HC350.ToString
+        portTxt.Text = UDP_DEFAULT_PORT.ToString
     End Sub
 
     Private Sub btnRefreshPorts_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnRefreshPorts.Click

@@ -5,7 +5,7 @@ Public Class ConnectionDetails
     ''' Neither constructor assigns this, so every instance keeps 50000 until a caller sets it
     ''' directly.
     ''' </summary>
-    Public _UDPPort As Integer = 50000
+    Public _UDPPort As Integer = UDP_DEFAULT_PORT
     Public _ComPort As Integer
     Public _EthPort As Integer
     ''' <summary>
@@ -14,7 +14,7 @@ Public Class ConnectionDetails
     Public Sub New()
         _CommunicationMethod = Globals.CommunicationMethods.No_Communication
         _IPAddress = "0.0.0.0"
-        _EthPort = 50000
+        _EthPort = UDP_DEFAULT_PORT
         _ComPort = 1
     End Sub
     Public Sub New(ByVal pCommunicationMethod As Globals.CommunicationMethods, ByVal pIPAddress As String, ByVal pEthPort As Integer, ByVal pComPort As Integer)

@@ -10,8 +10,7 @@ Public Module Globals
 
 
     ''' <summary>
-    ''' The MAX_* limits match field sizes in the protocol layout below; the offsets repeat some of
-    ''' them as literals.
+    ''' The MAX_* limits match field sizes in the protocol layout below.
     ''' </summary>
     Public Const MAX_BUTTON_COUNT As Integer = 48
 
@@ -65,11 +64,7 @@ Public Module Globals
     Public Const PROTOCOL_INDEX_MACRO_INDEX As Integer = PROTOCOL_INDEX_BODY_OFFSET
     Public Const PROTOCOL_INDEX_COMMAND_INDEX As Integer = PROTOCOL_INDEX_MACRO_INDEX + 1
     Public Const PROTOCOL_INDEX_COMMAND_DESCRIPTION As Integer = PROTOCOL_INDEX_COMMAND_INDEX + 1
-    ''' <summary>
-    ''' The 25 here is written as a literal rather than MAX_COMMAND_DESCRIPTION_LENGTH, so changing
-    ''' that limit does not move the later offsets. The two must be kept equal by hand.
-    ''' </summary>
-    Public Const PROTOCOL_INDEX_COMMAND_DELAY As Integer = PROTOCOL_INDEX_COMMAND_DESCRIPTION + 25
+    Public Const PROTOCOL_INDEX_COMMAND_DELAY As Integer = PROTOCOL_INDEX_COMMAND_DESCRIPTION + MAX_COMMAND_DESCRIPTION_LENGTH
     Public Const PROTOCOL_INDEX_COMMAND_PORT As Integer = PROTOCOL_INDEX_COMMAND_DELAY + 2
     ''' <summary>
     ''' The length field takes 2 bytes because MAX_COMMAND_LENGTH (324) does not fit in one byte.
@@ -78,10 +73,9 @@ Public Module Globals
     Public Const PROTOCOL_INDEX_COMMAND_BYTES As Integer = PROTOCOL_INDEX_COMMAND_LENGTH + 2
 
     ''' <summary>
-    ''' The 324 here is written as a literal rather than MAX_COMMAND_LENGTH, so the two must be kept
-    ''' equal by hand. Everything after this offset shifts if the command byte area changes size.
+    ''' Everything after this offset shifts if the command byte area changes size.
     ''' </summary>
-    Public Const PROTOCOL_INDEX_COMMAND_LEDS_ENABLE As Integer = PROTOCOL_INDEX_COMMAND_BYTES + 324
+    Public Const PROTOCOL_INDEX_COMMAND_LEDS_ENABLE As Integer = PROTOCOL_INDEX_COMMAND_BYTES + MAX_COMMAND_LENGTH
     Public Const PROTOCOL_INDEX_COMMAND_LEDS_SET As Integer = PROTOCOL_INDEX_COMMAND_LEDS_ENABLE + 4
 
 

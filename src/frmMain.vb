@@ -230,8 +230,8 @@ Public Class frmMain
         Dim s As Socket = Nothing
         Dim bytesSent As Integer = 0
         s = New Socket(AddressFamily.InterNetwork, SocketType.Dgram, ProtocolType.Udp)
-        s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, 5000)
-        s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, 5000)
+        s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReceiveTimeout, UDP_TIMEOUT_THRESHOLD)
+        s.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.SendTimeout, UDP_TIMEOUT_THRESHOLD)
 
         While (timeOut > Now)
             Try
