@@ -100,12 +100,8 @@ Public Module Globals
     Public Const UDP_TIMEOUT_THRESHOLD As Integer = 5000 '[ms]
 
 
-    ''' <summary>
-    ''' These channel values are taken from the port constants: ON is (255, 255, 64) and OFF is (64,
-    ''' 64, 64). Changing PORT_UNDEFINED or PORT_IR_FIRST therefore also changes these colors.
-    ''' </summary>
-    Public COLOR_LED_STATE_ON As Color = Color.FromArgb(PORT_UNDEFINED, PORT_UNDEFINED, PORT_IR_FIRST)
-    Public COLOR_LED_STATE_OFF As Color = Color.FromArgb(PORT_IR_FIRST, PORT_IR_FIRST, PORT_IR_FIRST)
+    Public COLOR_LED_STATE_ON As Color = Color.FromArgb(255, 255, 64)
+    Public COLOR_LED_STATE_OFF As Color = Color.FromArgb(64, 64, 64)
     ''' <summary>
     ''' DONT_CHANGE and DISABLED hold the same RGB value, and Color equality compares values, so a
     ''' color alone cannot tell these two states apart.
