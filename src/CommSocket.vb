@@ -955,17 +955,16 @@ Public Class CommSocket
                 Catch ex As Exception
                 End Try
 
-                ' Not CBool(0) is True and Not CBool(1) is False. On serial, success needs a reply
-                ' containing "OK".
+                ' On serial, success needs a reply containing "OK".
                 If (rcButton < 0) OrElse (rBuffButton Is Nothing) Then
                 Else
                     If (System.Text.Encoding.ASCII.GetString(rBuffButton).Contains("OK")) Then
-                        CommPingDevice = Not CBool(0)
+                        CommPingDevice = True
                         Exit Function
                     End If
                 End If
 
-                CommPingDevice = Not CBool(1)
+                CommPingDevice = False
                 Exit Function
             ElseIf (pConnectionDetails._CommunicationMethod = Globals.CommunicationMethods.Ethernet_UDP) Then
                 Dim rcBuff As Byte()
@@ -974,10 +973,10 @@ Public Class CommSocket
 
                 ' On UDP any non-Nothing reply counts as success; the content is not checked.
                 If (rcBuff Is Nothing) Then
-                    CommPingDevice = Not CBool(1)
+                    CommPingDevice = False
                     Exit Function
                 Else
-                    CommPingDevice = Not CBool(0)
+                    CommPingDevice = True
                     Exit Function
                 End If
             End If
@@ -1007,12 +1006,12 @@ Public Class CommSocket
                 Else
                     ' On serial this probe succeeds only if the reply contains "~02@ OK".
                     If (System.Text.Encoding.ASCII.GetString(rBuffButton).Contains("~02@ OK")) Then
-                        CommPingIRCaptureDevice = Not CBool(0)
+                        CommPingIRCaptureDevice = True
                         Exit Function
                     End If
                 End If
 
-                CommPingIRCaptureDevice = Not CBool(1)
+                CommPingIRCaptureDevice = False
                 Exit Function
             ElseIf (pConnectionDetails._CommunicationMethod = Globals.CommunicationMethods.Ethernet_UDP) Then
                 Dim rcBuff As Byte()
@@ -1020,10 +1019,10 @@ Public Class CommSocket
                 rcBuff = CommIdentifyDevice(pConnectionDetails)
 
                 If (rcBuff Is Nothing) Then
-                    CommPingIRCaptureDevice = Not CBool(1)
+                    CommPingIRCaptureDevice = False
                     Exit Function
                 Else
-                    CommPingIRCaptureDevice = Not CBool(0)
+                    CommPingIRCaptureDevice = True
                     Exit Function
                 End If
             End If

@@ -57,7 +57,7 @@ Public Class frmMain
         iFilenameLen = PacketSize - 6
         iTmp = PacketSize - 4
 
-        Dim  robj() As Byte = CType(New Byte() {65, 65}, Byte())
+        Dim robj() As Byte = New Byte() {65, 65}
         Dim x As Integer
         Dim iProgress As Integer
 
@@ -141,7 +141,7 @@ Public Class frmMain
         Dim PacketSize As Integer = 60
         Dim iBufferSize As Integer = CInt((f.Length / (PacketSize - 6)))
 
-        Dim ss(iBufferSize) As [String]
+        Dim ss(iBufferSize) As String
 
         Dim SendData As Byte()() = CreatePacketForUpgrade(f)
         x = (SendData.Length / 100).ToString
@@ -198,7 +198,7 @@ Public Class frmMain
 
         For i As Integer = 0 To 40000
 
-            Dim Buff As [String] = "#NAME? " & Chr(&HD)
+            Dim Buff As String = "#NAME? " & Chr(&HD)
             Dim SendStringData As Byte() = Encoding.ASCII.GetBytes(Buff)
             flag = False
             CommSocket._serialPort.Write(SendStringData, 0, SendStringData.Length)
