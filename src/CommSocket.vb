@@ -303,24 +303,18 @@ Public Class CommSocket
         sendingBackColor = Main.lblInfo.BackColor
 
         Dim devIP As Net.IPAddress = Net.IPAddress.Parse(pIPAddress)
-        Dim localEndPoint As New IPEndPoint(devIP, 50000)
         Dim countSentBytes As Integer = 102
         ' The packet layout is 2 bytes page number, 2 bytes length, 100 data bytes, then a 2-byte
         ' "AA" trailer: 106 bytes, indexes 0..105.
         Dim tmpBuff(0 To countSentBytes + 3) As Byte
-        Dim multicastAddr As Net.IPAddress
         Dim receiveTimeout As DateTime
-        Dim Remote As IPEndPoint
         Dim s As Socket = Nothing
-        Dim DeviceId As Integer = 0
         Dim receivedMessage(-1) As String  'This is an array of string (containing messages we receive from device)
         Dim ByteSentOrError As Integer
-        Dim tmpFileCHuck As String
         Dim PageAddress0, PageAddress1, PageLenght0, PageLenght1 As Byte
 
         Dim PageMapSize As Integer
         Dim PageMapResidual As Integer
-        Dim percentCompeted As Double
         Dim Percentage As Integer
 
         Try
@@ -350,9 +344,6 @@ Public Class CommSocket
 
             Dim endOfMessage() As Byte = {AscW("A"), AscW("A")}
 
-            percentCompeted = PageMapSize / 100
-            Percentage = CInt(percentCompeted.ToString)
-
             ' This method writes to Main's controls directly, so it must run on the UI thread.
             Main.ProgressBar2.Value = 0
             Main.ProgressBar2.Maximum = 100
@@ -380,7 +371,6 @@ Public Class CommSocket
                     ' at the start of the image. The stream belongs to the caller and is not
                     ' closed here.
                     f.Read(tmpBuff, 4, countSentBytes - 2) 'This is the buffer containing the ONE CHUCK of the file
-                    tmpFileCHuck = System.Text.Encoding.ASCII.GetString(tmpBuff, 4, countSentBytes - 2)
 
                     ' Page numbers start at 1 and go high byte first. For example, i = 299 gives
                     ' page 300, sent as 1, 44. A page number above 65535 does not fit the Byte and
@@ -455,7 +445,6 @@ Public Class CommSocket
                 Percentage = CInt((i + 1) / (PageMapSize + 1) * 85)
 
                 Main.ProgressBar2.Value = Percentage
-                DeviceId = Percentage
                 Main.lblLeftTime.Text = "Uploading ... " & vbCrLf & Percentage.ToString() & "% Completed"
 
             Next i
@@ -554,7 +543,7 @@ Public Class CommSocket
     Public Function ReceiveWaitCOM(ByRef inputBytes As Byte(), ByVal timeoutMilliseconds As Long) As Boolean
         Dim readBufferSize, currentReadBufferSize As Integer
         Dim timeoutTicks, currentTicks, lastCheckTicks, deltaTicks As Long
-        Dim numberOfReadBufferSizeBytes, lastReadBufferSize As Integer
+        Dim lastReadBufferSize As Integer
 
         If (ValidateCOM() = False) Then
             ReceiveWaitCOM = False
@@ -710,10 +699,7 @@ Public Class CommSocket
 
         Dim count As Integer
         Dim devIP As Net.IPAddress = Net.IPAddress.Parse(pIPAddress)
-        Dim localEndPoint As New IPEndPoint(devIP, 50000)
-        Dim multicastAddr As Net.IPAddress
         Dim receiveTimeout As DateTime
-        Dim Remote As IPEndPoint
         Dim s As Socket = Nothing
 
         Try
@@ -743,7 +729,6 @@ Public Class CommSocket
             ' 5 s send and receive timeouts apply only to the blocking calls; the wait loop below
             ' uses its own 5 s deadline.
             count = s.SendTo(sBuff, 0, sBuff.Length, SocketFlags.None, remoteEndPoint)
-            Dim av As Integer = s.Available
             If (count > 0) Then
                 receiveTimeout = Now.AddMilliseconds(UDP_TIMEOUT_THRESHOLD)
 
@@ -828,10 +813,7 @@ Public Class CommSocket
         CheckIPvalidation(pIPAddress)
 
         Dim devIP As Net.IPAddress = Net.IPAddress.Parse(pIPAddress)
-        Dim localEndPoint As New IPEndPoint(devIP, 50000)
-        Dim multicastAddr As Net.IPAddress
         Dim receiveTimeout As DateTime
-        Dim Remote As IPEndPoint
         Dim s As Socket = Nothing
 
         Try
@@ -945,15 +927,8 @@ Public Class CommSocket
                 Dim sBuffButton As Byte() = {35, 13}
                 Dim rBuffButton As Byte() = Nothing
                 Dim rcButton As Int32
-                Dim comStr As String
 
                 rcButton = CommunicateWithDevice(pConnectionDetails, sBuffButton, rBuffButton)
-
-                ' GetString throws on a Nothing buffer; the empty Catch absorbs it.
-                Try
-                    comStr = System.Text.Encoding.ASCII.GetString(rBuffButton)
-                Catch ex As Exception
-                End Try
 
                 ' On serial, success needs a reply containing "OK".
                 If (rcButton < 0) OrElse (rBuffButton Is Nothing) Then
@@ -993,14 +968,8 @@ Public Class CommSocket
                 Dim sBuffButton As Byte() = {35, 13}
                 Dim rBuffButton As Byte() = Nothing
                 Dim rcButton As Int32
-                Dim comStr As String
 
                 rcButton = CommunicateWithDevice(pConnectionDetails, sBuffButton, rBuffButton)
-
-                Try
-                    comStr = System.Text.Encoding.ASCII.GetString(rBuffButton)
-                Catch ex As Exception
-                End Try
 
                 If (rcButton < 0) OrElse (rBuffButton Is Nothing) Then
                 Else
@@ -1053,7 +1022,6 @@ Public Class CommSocket
     Public Function CommGetLedsStatus(ByRef pConnectionDetails As ConnectionDetails) As Byte()
         Dim sBuffPort As Byte() = {0, 0, 0, 7, 0, 0, 0}
         Dim rBuffPort As Byte() = Nothing
-        Dim rBuffPortTmp As Byte()
         Dim rcPort As Int32
         Dim ledMapCount As Byte
         Dim rBuffLeds As Byte()
@@ -1065,8 +1033,7 @@ Public Class CommSocket
         Dim i As Integer
         ' The reply must be at least 40 bytes. With the count capped at 32, the highest index read
         ' is 8 + 31 = 39.
-        If ((rcPort < 0) OrElse (rBuffPort Is Nothing) OrElse (rBuffPort.Length < 40)) Then i = 0 Else i = 1
-        If (i = 1) Then
+        If Not ((rcPort < 0) OrElse (rBuffPort Is Nothing) OrElse (rBuffPort.Length < 40)) Then
             ledMapCount = rBuffPort(7)
             ' A count over 32 becomes 0, which yields an empty array rather than Nothing. Nothing
             ' therefore means the exchange failed, and empty means no usable LED count.
@@ -1292,14 +1259,12 @@ Public Class CommSocket
 
         rcPort = CommunicateWithDevice(pConnectionDetails, sBuffPort, rBuffPort)
 
-        Dim replyState As Integer
         ' Success requires a positive result code and a reply starting with "OK BTN HDR". Any
         ' other outcome returns False.
-        If ((rcPort <= 0) OrElse (rBuffPort Is Nothing) OrElse (rBuffPort.Length <= 0) OrElse (Not System.Text.Encoding.ASCII.GetString(rBuffPort).StartsWith("OK BTN HDR"))) Then replyState = 0 Else replyState = 1
-        If (replyState = 1) Then
-            Return True
-        Else
+        If ((rcPort <= 0) OrElse (rBuffPort Is Nothing) OrElse (rBuffPort.Length <= 0) OrElse (Not System.Text.Encoding.ASCII.GetString(rBuffPort).StartsWith("OK BTN HDR"))) Then
             Return False
+        Else
+            Return True
         End If
     End Function
 

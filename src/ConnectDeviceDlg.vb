@@ -76,9 +76,6 @@ Public Class ConnectDeviceDlg
             Else
                 selectedCommunicationMethod = Globals.CommunicationMethods.Ethernet_UDP
 
-                Dim ip As String
-                ip = Me.iptxtAddress.IPaddress
-
                 Dim name As String
                 name = Me.txtName.Text
 

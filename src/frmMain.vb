@@ -49,24 +49,15 @@ Public Class frmMain
         Dim iRepeats As Integer = CInt((f.Length) \ (PacketSize - 6))
         Dim iLastRepeatSize As Integer = CInt(f.Length Mod (PacketSize - 6))
 
-
-        Dim SendBuffer(PacketSize - 1) As Byte
-
         Dim iTmp As Integer
         Dim sFilename As String
         iFilenameLen = PacketSize - 6
         iTmp = PacketSize - 4
 
         Dim robj() As Byte = New Byte() {65, 65}
-        Dim x As Integer
-        Dim iProgress As Integer
-
-
-        x = (iRepeats / 100).ToString
 
         ' There are iRepeats + 1 entries, one per packet including the final short one.
         Dim SendBufferArr()() As Byte = New Byte(iRepeats)() {}
-        x = (iRepeats / 25).ToString
 
 
         ' ss receives the ASCII text of each packet's data, at the same index as the packet.
@@ -74,7 +65,7 @@ Public Class frmMain
         For iCount As Integer = 0 To iRepeats
 
             If iCount = iRepeats Then
-                Dim LastBuffer(CInt((iLastRepeatSize + 6) - 1)) As Byte
+                Dim LastBuffer(iLastRepeatSize + 6 - 1) As Byte
                 PacketSize = iLastRepeatSize + 6
                 iTmp = PacketSize - 4
                 f.Read(LastBuffer, 4, iLastRepeatSize)
@@ -97,9 +88,7 @@ Public Class frmMain
                 ss(iCount) = sFilename
 
             Else
-                If (iCount Mod 100 = 0) Then iProgress = 0
-
-                Dim tmp(CInt((PacketSize - 1))) As Byte
+                Dim tmp(PacketSize - 1) As Byte
                 f.Read(tmp, 4, iFilenameLen)
                 bSizeHi = CByte(((iCount + 1) \ 256))
                 bSizeLo = CByte(((iCount + 1) Mod 256))
@@ -137,14 +126,7 @@ Public Class frmMain
         Dim iFilesize As Integer = CInt(f.Length)
         Dim sDummy As String = "#LDFW " + iFilesize.ToString + Chr(&HD)
         Dim SendStringData As Byte() = Encoding.ASCII.GetBytes(sDummy)
-        Dim x As Integer
-        Dim PacketSize As Integer = 60
-        Dim iBufferSize As Integer = CInt((f.Length / (PacketSize - 6)))
-
-        Dim ss(iBufferSize) As String
-
         Dim SendData As Byte()() = CreatePacketForUpgrade(f)
-        x = (SendData.Length / 100).ToString
 
         Dim k As Integer
         Me.lblInfo.Visible = True
@@ -177,7 +159,6 @@ Public Class frmMain
                     Return False
                 End If
             End While
-            Dim p As Integer = CInt(k / SendData.Length * 85)
 
         Next
         ' The transfer succeeds only if the last reply contains "OK".
