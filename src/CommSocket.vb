@@ -901,9 +901,9 @@ Public Class CommSocket
     ' INPUTS:  reference to actual connection details
     ' OUTPUT: response string
     Public Function CommIdentifyDevice(ByRef pConnectionDetails As ConnectionDetails) As Byte()
-        Dim zcomIPDiscover As String = "~01@ OK"
-        Dim rcomIPDiscover As String = "#" & vbCr
-        Dim sBuffIP As Byte() = System.Text.Encoding.ASCII.GetBytes(rcomIPDiscover)
+        Dim comIPDiscoverReply As String = "~01@ OK"
+        Dim comIPDiscover As String = "#" & vbCr
+        Dim sBuffIP As Byte() = System.Text.Encoding.ASCII.GetBytes(comIPDiscover)
         Dim rBuffIP As Byte() = Nothing
         Dim rcIP As Int32
 

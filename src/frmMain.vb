@@ -12,7 +12,7 @@ Public Class frmMain
     Public Event AfterReceive As EventHandler
 
     Private cmdCounter As Integer = 0
-    Private ss As String() = New String() {}
+    Private packetTexts As String() = New String() {}
     Dim IsMasterMachineDisconnected As Boolean = False
 
     ' Empty until a reply sets it, so the send loop can test it before the first reply.
@@ -31,7 +31,7 @@ Public Class frmMain
     End Sub
 
     ''' <summary>
-    ''' Each packet is a 4-byte header, up to 54 data bytes and the 2-byte trailer robj. Header
+    ''' Each packet is a 4-byte header, up to 54 data bytes and the 2-byte "AA" trailer. Header
     ''' bytes 0-1 hold the 1-based packet number, high byte first; bytes 2-3 hold the packet length
     ''' minus 4 (data plus trailer). For a 120-byte file this gives two 60-byte packets and a 3rd of
     ''' 18 bytes whose length field is 14.
@@ -43,25 +43,26 @@ Public Class frmMain
         Dim bDataHi As Byte
         Dim bDataLo As Byte
         Dim PacketSize As Integer = 60
-        Dim iFilenameLen As Integer
+        Dim iDataLength As Integer
         ' A file whose length is an exact multiple of 54 still gets a final packet with no data, 6
         ' bytes long with length field 2.
         Dim iRepeats As Integer = CInt((f.Length) \ (PacketSize - 6))
         Dim iLastRepeatSize As Integer = CInt(f.Length Mod (PacketSize - 6))
 
         Dim iTmp As Integer
-        Dim sFilename As String
-        iFilenameLen = PacketSize - 6
+        Dim sPacketText As String
+        iDataLength = PacketSize - 6
         iTmp = PacketSize - 4
 
-        Dim robj() As Byte = New Byte() {65, 65}
+        Dim endOfMessage() As Byte = New Byte() {65, 65}
 
         ' There are iRepeats + 1 entries, one per packet including the final short one.
         Dim SendBufferArr()() As Byte = New Byte(iRepeats)() {}
 
 
-        ' ss receives the ASCII text of each packet's data, at the same index as the packet.
-        ReDim Preserve ss(iRepeats)
+        ' packetTexts receives the ASCII text of each packet's data, at the same index as the
+        ' packet.
+        ReDim Preserve packetTexts(iRepeats)
         For iCount As Integer = 0 To iRepeats
 
             If iCount = iRepeats Then
@@ -81,15 +82,15 @@ Public Class frmMain
                 LastBuffer(1) = bSizeLo
                 LastBuffer(2) = bDataHi
                 LastBuffer(3) = bDataLo
-                LastBuffer(PacketSize - 2) = robj(0)
-                LastBuffer(PacketSize - 1) = robj(1)
+                LastBuffer(PacketSize - 2) = endOfMessage(0)
+                LastBuffer(PacketSize - 1) = endOfMessage(1)
                 SendBufferArr(iCount) = LastBuffer
-                sFilename = Encoding.ASCII.GetString(LastBuffer, 4, PacketSize - 6)
-                ss(iCount) = sFilename
+                sPacketText = Encoding.ASCII.GetString(LastBuffer, 4, PacketSize - 6)
+                packetTexts(iCount) = sPacketText
 
             Else
                 Dim tmp(PacketSize - 1) As Byte
-                f.Read(tmp, 4, iFilenameLen)
+                f.Read(tmp, 4, iDataLength)
                 bSizeHi = CByte(((iCount + 1) \ 256))
                 bSizeLo = CByte(((iCount + 1) Mod 256))
                 bDataHi = CByte(iTmp \ 256)
@@ -98,11 +99,11 @@ Public Class frmMain
                 tmp(1) = bSizeLo
                 tmp(2) = bDataHi
                 tmp(3) = bDataLo
-                tmp(PacketSize - 2) = robj(0)
-                tmp(PacketSize - 1) = robj(1)
+                tmp(PacketSize - 2) = endOfMessage(0)
+                tmp(PacketSize - 1) = endOfMessage(1)
                 SendBufferArr(iCount) = tmp
-                sFilename = Encoding.ASCII.GetString(tmp, 4, PacketSize - 6)
-                ss(iCount) = sFilename
+                sPacketText = Encoding.ASCII.GetString(tmp, 4, PacketSize - 6)
+                packetTexts(iCount) = sPacketText
 
             End If
         Next
@@ -111,7 +112,7 @@ Public Class frmMain
     End Function
 
 
-    Private Sub LoadFWUpgrade_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
 
         btnStart.Enabled = False
         ' With no control box the dialog can only be closed through the Close button.
@@ -124,8 +125,8 @@ Public Class frmMain
     Private Function SendingUpgardeFileThrowUsb(ByVal f As FileStream) As Boolean
 
         Dim iFilesize As Integer = CInt(f.Length)
-        Dim sDummy As String = "#LDFW " + iFilesize.ToString + Chr(&HD)
-        Dim SendStringData As Byte() = Encoding.ASCII.GetBytes(sDummy)
+        Dim sLoadFirmwareCommand As String = "#LDFW " + iFilesize.ToString + Chr(&HD)
+        Dim SendStringData As Byte() = Encoding.ASCII.GetBytes(sLoadFirmwareCommand)
         Dim SendData As Byte()() = CreatePacketForUpgrade(f)
 
         Dim k As Integer
@@ -155,7 +156,7 @@ Public Class frmMain
                 End If
                 ' A reply containing "ERR" aborts the transfer at once, without waiting for the
                 ' timeout.
-                If (stringResult.Contains("ERR") = True) Then
+                If (StringResult.Contains("ERR") = True) Then
                     Return False
                 End If
             End While
